@@ -43,7 +43,7 @@ Public Class ReconcileTests
         Return closedByCheck
     End Function
 
-    Private Shared Function TreeNode(frm As frm_reconcile, name As String) As Node
+    Private Shared Function KeynoteNode(frm As frm_reconcile, name As String) As Node
         Return frm.AdvTree_KNTree.Nodes.Cast(Of Node).First(Function(n) n.Name = name)
     End Function
 
@@ -68,7 +68,7 @@ Public Class ReconcileTests
     <Fact>
     Public Sub Expanding_LoadsChildrenHidingDeletedAndMarkingDuplicatedWorksections()
         ShowDialog(Sub(frm)
-                       Dim finishes = TreeNode(frm, "F")
+                       Dim finishes = KeynoteNode(frm, "F")
                        finishes.Expand()
                        Dim children = finishes.Nodes.Cast(Of Node).ToList()
                        Assert.Equal({"F10", "F20"}, children.Select(Function(n) n.Name))
@@ -79,7 +79,7 @@ Public Class ReconcileTests
                        children(0).Expand()
                        Assert.Equal({"F10.1"}, children(0).Nodes.Cast(Of Node).Select(Function(n) n.Name))
 
-                       Dim masonry = TreeNode(frm, "M")
+                       Dim masonry = KeynoteNode(frm, "M")
                        masonry.Expand()
                        Assert.Equal(1, masonry.Nodes.Count)
                        Assert.Equal("<font color='blue'>Duplicate – Either remove or renumber section in NG2</font>", DirectCast(masonry.Nodes(0), Node).Cells(1).Text)
@@ -114,7 +114,7 @@ Public Class ReconcileTests
                        frm.SuperGridControl1.ClearSelection()
                        frm.SuperGridControl1.Rows(1).Selected = True
                        GetType(TreeView).GetMethod("OnItemDrag", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                           Invoke(frm.AdvTree_KNTree, {New ItemDragEventArgs(MouseButtons.Left, TreeNode(frm, "F"))})
+                           Invoke(frm.AdvTree_KNTree, {New ItemDragEventArgs(MouseButtons.Left, KeynoteNode(frm, "F"))})
                        Assert.False(cancelled)
                    End Sub)
     End Sub
