@@ -379,6 +379,7 @@ Public Class frm_reconcile
 
             If exitResult = System.Windows.MessageBoxResult.Yes Then
                 Me.Close()
+                Exit Sub
 
             Else
                 Exit Sub
