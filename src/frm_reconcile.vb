@@ -432,13 +432,13 @@ Public Class frm_reconcile
                     ' still gets the other. A failure on one element does not stop the remaining
                     ' rows.
                     Try
-                        revitElement.Parameter(CType(-1140422, BuiltInParameter)).Set(keynoteData)
+                        revitElement.Parameter(BuiltInParameter.KEYNOTE_PARAM).Set(keynoteData)
 
                     Catch ex As Exception
 
                     End Try
                     Try
-                        revitElement.Parameter(CType(-1140421, BuiltInParameter)).Set(keynoteData)
+                        revitElement.Parameter(BuiltInParameter.KEYNOTE_NUMBER).Set(keynoteData)
 
                     Catch ex As Exception
 
