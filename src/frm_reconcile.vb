@@ -254,7 +254,6 @@ Public Class frm_reconcile
                     ' placeholder and avoids repeated entries.
                     nodParent.Nodes.Clear()
 
-                    Dim parantdoctype = DirectCast(nodParent.Tag, cl_kn_NextGenDoc)
                     For Each dr In kblst_itms
                         Dim childNode As New DevComponents.AdvTree.Node
 
@@ -271,7 +270,7 @@ Public Class frm_reconcile
                             If Not dr.KeynoteText = "" Then cell2.Text = " - " & dr.KeynoteText.ToString
                             cell1.Editable = False
 
-                            If parantdoctype.KeynoteType = "WS" Then cell2.Editable = False
+                            If group_dr.KeynoteType = "WS" Then cell2.Editable = False
                             cell1.Tooltip = dr.KeynoteNo & " - " & dr.KeynoteText
                             cell2.Tooltip = dr.KeynoteNo & " - " & dr.KeynoteText
                             childNode.Cells.Add(cell1)
@@ -280,7 +279,7 @@ Public Class frm_reconcile
 
                             Try
                                 'add keynote child if worksection
-                                If parantdoctype.KeynoteType = "WS" Then
+                                If group_dr.KeynoteType = "WS" Then
                                     Dim kblst2_itms = (From vp In SharedVars.kn_NextGenDoc
                                                        Where vp.KeynoteParant = dr.KeynoteNo
                                                        Select (vp))
@@ -316,7 +315,7 @@ Public Class frm_reconcile
                                 dr.superToolTipProv = newToolTipProv
 
 
-                                If parantdoctype.KeynoteType = "Clause" Or parantdoctype.KeynoteType = "UserRoot" Then
+                                If group_dr.KeynoteType = "Clause" Or group_dr.KeynoteType = "UserRoot" Then
                                     Dim kbDate As String = ""
                                     Try
                                         kbDate = dr.dateModified
@@ -339,7 +338,7 @@ Public Class frm_reconcile
                                 shared_Error.errorReport(ex)
                             End Try
 
-                            If parantdoctype.KeynoteType = "Clause" Or parantdoctype.KeynoteType = "UserRoot" Then
+                            If group_dr.KeynoteType = "Clause" Or group_dr.KeynoteType = "UserRoot" Then
                             Else
                             End If
 
@@ -508,8 +507,7 @@ skipme:
         For Each buildrow As DevComponents.DotNetBar.SuperGrid.GridRow In SuperGridControl1.PrimaryGrid.Rows
             ' The check uses row selection, not the checkbox, so a drag is allowed when a row is
             ' selected even if nothing is checked.
-            Dim rselected = buildrow.IsSelected
-            If rselected = True Then
+            If buildrow.IsSelected = True Then
                 checkedflag = True
                 Exit For
             End If
@@ -528,8 +526,7 @@ skipme:
         ' rows.
         For Each buildrow As DevComponents.DotNetBar.SuperGrid.GridRow In SuperGridControl1.PrimaryGrid.Rows
 
-            Dim rselected = buildrow.IsSelected
-            If rselected = True Then
+            If buildrow.IsSelected = True Then
 
                 buildrow.Checked = True
             End If
