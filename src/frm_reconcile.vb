@@ -47,12 +47,12 @@ Public Class frm_reconcile
 
             ' Rows.Last() is the row added just above, so the Tag is attached to the right
             ' element.
-            Dim buildrowcells = DirectCast(SuperGridControl1.PrimaryGrid.Rows.Last(), DevComponents.DotNetBar.SuperGrid.GridRow)
+            Dim addedRow = DirectCast(SuperGridControl1.PrimaryGrid.Rows.Last(), DevComponents.DotNetBar.SuperGrid.GridRow)
 
             ' The Tag starts as an ElementId. assignKeynotes replaces it with an "id|choice"
             ' string, and Apply writes only rows whose Tag is a String, so rows never assigned are
             ' left untouched.
-            buildrowcells.Tag = existingElement.ElementID
+            addedRow.Tag = existingElement.ElementID
         Next
         For Each unrelatedElement In SharedVars.UnrelatedKNElements
             If unrelatedElement.familyname = "" Then
@@ -65,9 +65,9 @@ Public Class frm_reconcile
 
             End If
 
-            Dim buildrowcells = DirectCast(SuperGridControl1.PrimaryGrid.Rows.Last(), DevComponents.DotNetBar.SuperGrid.GridRow)
+            Dim addedRow = DirectCast(SuperGridControl1.PrimaryGrid.Rows.Last(), DevComponents.DotNetBar.SuperGrid.GridRow)
 
-            buildrowcells.Tag = unrelatedElement.ElementID
+            addedRow.Tag = unrelatedElement.ElementID
         Next
 
         refreshKBPalletteNew()
@@ -166,10 +166,10 @@ Public Class frm_reconcile
         AdvTree_KNTree.Nodes.Add(remove_node)
 
         'add Leave unassigned
-        Dim nodone As New DevComponents.AdvTree.Node
-        nodone.Text = "<b>LEAVE UNASSIGNED</b>"
-        nodone.Tag = Nothing
-        AdvTree_KNTree.Nodes.Add(nodone)
+        Dim leave_node As New DevComponents.AdvTree.Node
+        leave_node.Text = "<b>LEAVE UNASSIGNED</b>"
+        leave_node.Tag = Nothing
+        AdvTree_KNTree.Nodes.Add(leave_node)
 
         For Each nextGenItem As cl_kn_NextGenDoc In kbLst
             Dim nodParent As New DevComponents.AdvTree.Node
